@@ -83,4 +83,90 @@ Public Class Gen3DflowsTests
         Run("zones", "lakes")
         Assert.Equal({"zones", "lakes"}, sLayers)
     End Sub
+
+    <Fact>
+    Public Sub PickingALayerListsItsFields()
+        Dim sZones() As String = Nothing, sLakes() As String = Nothing
+        SetText("lstLayer", "zones")
+        OnDialog(Sub(f) sZones = Items(f, "lstField"))
+        SetText("lstLayer", "lakes")
+        OnDialog(Sub(f) sLakes = Items(f, "lstField"))
+        Click("btnCancel")
+        Run("zones", "lakes")
+        Assert.Equal({"FID", "Shape", "ZONE_ID", "AREA", "NAME"}, sZones)
+        Assert.Equal({"FID", "Shape", "LAKE_NO"}, sLakes)
+    End Sub
+
+    <Fact>
+    Public Sub FolderButtonSetsTheOutputAndACancelledDialogKeepsIt()
+        Dim sLabels As New List(Of String)
+        Click("btnFolder")
+        Save(Path.Combine(sOut, "flows"))
+        OnDialog(Sub(f) sLabels.Add(f.Controls("lblOutputLocation").Text))
+        Click("btnFolder")
+        Save(Nothing)
+        OnDialog(Sub(f) sLabels.Add(f.Controls("lblOutputLocation").Text))
+        Click("btnCancel")
+        Run("zones")
+        Assert.Equal({sOut & "\flows", sOut & "\flows"}, sLabels)
+    End Sub
+
+    ''' <summary>Picks the layer, field and height, chooses the output, presses OK and answers the question.</summary>
+    Private Sub Generate(ByVal sLayer As String, ByVal sField As String, ByVal sHeight As String, ByVal sAnswer As String)
+        SetText("lstLayer", sLayer)
+        SetText("lstField", sField)
+        SetText("txtHeight", sHeight)
+        Click("btnFolder")
+        Save(Path.Combine(sOut, "flows"))
+        Click("btnOK")
+        Answer(sAnswer)
+    End Sub
+
+    <Fact>
+    Public Sub OkWritesTheFlowLinesAndAddsThemToTheMap()
+        Generate("zones", "ZONE_ID", "2.6", "Yes")
+        Assert.Equal("zones" & vbLf & "flows" & vbLf, Run("zones").Replace(vbCr, ""))
+        Dim sFile = Path.Combine(sOut, "flows.shp")
+        Assert.Equal(ShapeType.PolyLineZM, Shapefile.GetShapeType(sFile))
+        Assert.Equal({"3 3 303: 1 1 3, 1 1 0", "3 12 312: 1 1 3, 12 2 0", "12 3 1203: 12 2 3, 1 1 0", "12 12 1212: 12 2 3, 12 2 0"},
+                     Shapefile.ReadAllFeatures(sFile).Select(Function(p) $"{p.Attributes("f_ZONE_ID")} {p.Attributes("t_ZONE_ID")} {p.Attributes("NetID")}: " &
+                         String.Join(", ", p.Geometry.Coordinates.Select(Function(c) $"{c.X} {c.Y} {c.Z}"))))
+        Assert.Equal(File.ReadAllText(Path.Combine(sData, "zones.prj")), File.ReadAllText(Path.Combine(sOut, "flows.prj")))
+    End Sub
+
+    <Fact>
+    Public Sub OkTakesTheObjectIdAndWritesNoPrjForALayerWithoutOne()
+        Generate("lakes", "FID", "1", "No")
+        Assert.Equal("", Run("lakes"))
+        Assert.Equal({0L}, Shapefile.ReadAllFeatures(Path.Combine(sOut, "flows.shp")).Select(Function(p) CLng(p.Attributes("NetID"))))
+        Assert.False(File.Exists(Path.Combine(sOut, "flows.prj")))
+    End Sub
+
+    <Fact>
+    Public Sub OkChecksEachInputWithItsOwnMessage()
+        Dim iPicked As Integer
+        Click("btnOK")
+        Answer("OK")
+        SetText("lstLayer", "zones")
+        Click("btnOK")
+        Answer("OK")
+        SetText("lstField", "ZONE_ID")
+        For Each sHeight In {"high", "-1", "1"}
+            SetText("txtHeight", sHeight)
+            Click("btnOK")
+            Answer("OK")
+        Next
+        Click("btnFolder")
+        Save(Path.Combine(sOut, "flows"))
+        SetText("lstField", "AREA")
+        Click("btnOK")
+        Answer("OK")
+        OnDialog(Sub(f) iPicked = CType(f.Controls("lstField"), ListBox).SelectedIndex)
+        Click("btnCancel")
+        Run("zones")
+        Assert.Equal({"A polygon layer needs to be selected!", "An ID field needs to be selected!", "A positive number should be assigned",
+                      "A positive number should be assigned", "An output name is not specified", "The field type of AREA is not INTEGER!"}, lstMessages)
+        Assert.Equal(-1, iPicked)
+        Assert.Empty(Directory.GetFiles(sOut))
+    End Sub
 End Class
