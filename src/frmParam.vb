@@ -31,7 +31,10 @@ Public Class frmParam
             Dim pLayer As ILayer
             pLayer = pMap.Layer(i)
 
-            lstLayer.Items.Add(pLayer.Name)
+            ' Only polygon feature layers are listed, as each flow joins the centroids of two polygons.
+            If TypeOf pLayer Is IFeatureLayer AndAlso CType(pLayer, IFeatureLayer).FeatureClass.ShapeType = esriGeometryType.esriGeometryPolygon Then
+                lstLayer.Items.Add(pLayer.Name)
+            End If
         Next i
     End Sub
     ''' <summary>
@@ -297,6 +300,8 @@ Public Class frmParam
         Dim lPntFeatCount As Long
         Dim pDataset As IDataset
         Dim pWorkspaceEdit As IWorkspaceEdit
+        Dim pFeatureCursor As IFeatureCursor
+        Dim pFeatures As New List(Of IFeature)
         ' A Nothing filter counts every feature in the class.
         lPntFeatCount = pPointFeatClass.FeatureCount(Nothing)
 
@@ -311,14 +316,19 @@ Public Class frmParam
         sTidIndex = pFlowFeatClass.FindField(sTidName)
         pPntIDIndex = pPointFeatClass.FindField(sPntIDName)
         sNetIDIndex = pFlowFeatClass.FindField(sNetIDName)
+        ' The features are read through a cursor, as object IDs may start at 1 or have gaps.
+        pFeatureCursor = pPointFeatClass.Search(Nothing, False)
+        pFeature = pFeatureCursor.NextFeature
+        Do Until pFeature Is Nothing
+            pFeatures.Add(pFeature)
+            pFeature = pFeatureCursor.NextFeature
+        Loop
 
         ' Every ordered pair (i, j) makes one line, including a polygon paired with itself, so n
         ' polygons give n * n lines.
         For i = 0 To lPntFeatCount - 1 'CF start from ZERO
 
-            ' The feature is fetched by object ID i, so this loop relies on object IDs matching 0
-            ' to count - 1.
-            pPntFeature = pPointFeatClass.GetFeature(i)
+            pPntFeature = pFeatures(i)
             pArea = pPntFeature.Shape
             pPoint = pArea.Centroid
             Dim newZA As IZAware
@@ -331,7 +341,7 @@ Public Class frmParam
             pPoint.Z = dFpointZ
 
             For j = 0 To lPntFeatCount - 1
-                pFeature = pPointFeatClass.GetFeature(j)
+                pFeature = pFeatures(j)
                 pSeg = New Line
                 pSeg.FromPoint = pPoint
                 Dim pArea1 As IArea

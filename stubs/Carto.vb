@@ -30,7 +30,7 @@ Namespace ESRI.ArcGIS.Carto
         Public Property FeatureClass As IFeatureClass Implements IFeatureLayer.FeatureClass
 
         Public Function Search(ByVal queryFilter As Object, ByVal recycling As Boolean) As ICursor Implements IFeatureLayer.Search
-            Return New Cursor With {.pClass = FeatureClass}
+            Return FeatureClass.Search(queryFilter, recycling)
         End Function
 
         Public ReadOnly Property SpatialReference As ISpatialReference Implements IGeoDataset.SpatialReference

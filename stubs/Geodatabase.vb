@@ -100,15 +100,19 @@ Namespace ESRI.ArcGIS.Geodatabase
         Function NextRow() As IFeature
     End Interface
 
+    Public Interface IFeatureCursor
+        Function NextFeature() As IFeature
+    End Interface
+
     Friend Class Cursor
-        Implements ICursor
-        Friend pClass As IFeatureClass
+        Implements ICursor, IFeatureCursor
+        Friend pClass As FeatureClass
         Private lNext As Integer
 
-        Public Function NextRow() As IFeature Implements ICursor.NextRow
-            If lNext = pClass.FeatureCount(Nothing) Then Return Nothing
+        Public Function NextRow() As IFeature Implements ICursor.NextRow, IFeatureCursor.NextFeature
+            If lNext = pClass.pRows.Count Then Return Nothing
             lNext += 1
-            Return pClass.GetFeature(lNext - 1)
+            Return pClass.pRows(lNext - 1)
         End Function
     End Class
 
@@ -179,9 +183,10 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IFeatureClass
         ReadOnly Property Fields As IFields
         ReadOnly Property AliasName As String
+        ReadOnly Property ShapeType As esriGeometryType
         Function FeatureCount(ByVal queryFilter As Object) As Integer
         Function FindField(ByVal name As String) As Integer
-        Function GetFeature(ByVal oid As Integer) As IFeature
+        Function Search(ByVal queryFilter As Object, ByVal recycling As Boolean) As IFeatureCursor
         Function CreateFeature() As IFeature
     End Interface
 
@@ -190,8 +195,8 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     ''' <summary>
-    ''' A shapefile's class: FID (its record number), Shape, then its dBASE fields. sPath is the
-    ''' shapefile's path without ".shp".
+    ''' A shapefile's class: FID (its record number), Shape, then its dBASE fields. Records marked
+    ''' deleted are left out, with their numbers. sPath is the shapefile's path without ".shp".
     ''' </summary>
     Public Class FeatureClass
         Implements IFeatureClass, IDataset
@@ -200,6 +205,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         Friend pRows As New List(Of Feature)
         Friend pSR As ISpatialReference
         Public Property Workspace As Object Implements IDataset.Workspace
+        Public Property GeometryType As esriGeometryType Implements IFeatureClass.ShapeType
 
         Public ReadOnly Property Fields As IFields Implements IFeatureClass.Fields
             Get
@@ -221,8 +227,8 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return pFields.FindField(name)
         End Function
 
-        Public Function GetFeature(ByVal oid As Integer) As IFeature Implements IFeatureClass.GetFeature
-            Return pRows(oid)
+        Public Function Search(ByVal queryFilter As Object, ByVal recycling As Boolean) As IFeatureCursor Implements IFeatureClass.Search
+            Return New Cursor With {.pClass = Me}
         End Function
 
         Public Function CreateFeature() As IFeature Implements IFeatureClass.CreateFeature
@@ -242,8 +248,19 @@ Namespace ESRI.ArcGIS.Geodatabase
                     pFields.AddField(New Field With {.Name = pDbfField.Name, .Type = eType})
                 Next
                 If pReader.Projection IsNot Nothing Then pSR = New SpatialReference With {.Wkt = pReader.Projection}
-                Do While pReader.Read()
-                    Dim lstValues As New List(Of Object) From {pRows.Count, Nothing}
+                Select Case pReader.ShapeType
+                    Case ShapeType.Polygon, ShapeType.PolygonM, ShapeType.PolygonZM
+                        GeometryType = esriGeometryType.esriGeometryPolygon
+                    Case ShapeType.PolyLine, ShapeType.PolyLineM, ShapeType.PolyLineZM
+                        GeometryType = esriGeometryType.esriGeometryPolyline
+                    Case Else
+                        GeometryType = esriGeometryType.esriGeometryPoint
+                End Select
+                Dim bDeleted As Boolean, lRecord As Integer = -1
+                Do While pReader.Read(bDeleted)
+                    lRecord += 1
+                    If bDeleted Then Continue Do
+                    Dim lstValues As New List(Of Object) From {lRecord, Nothing}
                     lstValues.AddRange(pReader.Fields.Select(Function(pDbfField) pDbfField.Value))
                     pRows.Add(New Feature With {.pClass = Me, .pValues = lstValues.ToArray(), .Shape = New Polygon With {.Shape = pReader.Geometry}})
                 Loop

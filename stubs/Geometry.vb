@@ -4,6 +4,7 @@ Imports NetTopologySuite.Geometries
 
 Namespace ESRI.ArcGIS.Geometry
     Public Enum esriGeometryType
+        esriGeometryPoint
         esriGeometryPolyline
         esriGeometryPolygon
     End Enum

@@ -76,11 +76,11 @@ Public Class Gen3DflowsTests
     End Sub
 
     <Fact>
-    Public Sub StartListsTheMapLayersAndCancelHidesTheDialog()
+    Public Sub StartListsThePolygonLayersAndCancelHidesTheDialog()
         Dim sLayers() As String = Nothing
         OnDialog(Sub(f) sLayers = Items(f, "lstLayer"))
         Click("btnCancel")
-        Run("zones", "lakes")
+        Run("zones", "wells", "lakes")
         Assert.Equal({"zones", "lakes"}, sLayers)
     End Sub
 
@@ -135,10 +135,10 @@ Public Class Gen3DflowsTests
     End Sub
 
     <Fact>
-    Public Sub OkTakesTheObjectIdAndWritesNoPrjForALayerWithoutOne()
+    Public Sub OkTakesTheObjectIdsPastADeletedFeatureAndWritesNoPrjForALayerWithoutOne()
         Generate("lakes", "FID", "1", "No")
         Assert.Equal("", Run("lakes"))
-        Assert.Equal({0L}, Shapefile.ReadAllFeatures(Path.Combine(sOut, "flows.shp")).Select(Function(p) CLng(p.Attributes("NetID"))))
+        Assert.Equal({11L}, Shapefile.ReadAllFeatures(Path.Combine(sOut, "flows.shp")).Select(Function(p) CLng(p.Attributes("NetID"))))
         Assert.False(File.Exists(Path.Combine(sOut, "flows.prj")))
     End Sub
 

@@ -1,4 +1,4 @@
-' Stand-in for the host program (ArcMap): it loads polygon shapefiles into its focus map, creates the
+' Stand-in for the host program (ArcMap): it loads shapefiles into its focus map, creates the
 ' plug-in's command, calls OnCreate and OnClick, and runs until the dialog is hidden. It draws
 ' nothing: its view's Refresh writes the map's layer names to standard output.
 Imports ESRI.ArcGIS.ArcMapUI
@@ -30,7 +30,7 @@ Public Class MxDocument
 End Class
 
 Public Module ArcMap
-    ''' <summary>Each argument is a polygon shapefile, added as a layer named after the file.</summary>
+    ''' <summary>Each argument is a shapefile, added as a layer named after the file.</summary>
     Public Sub Main(ByVal args() As String)
         Dim pApp As New HostApplication
         For Each sFile In args
