@@ -111,8 +111,7 @@ Public Class frmParam
             MessageBox.Show("An output name is not specified", "Error...", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
-        ' CInt rounds the height to a whole number, so 2.6 becomes 3.
-        dFpointZ = CInt(txtHeight.Text)
+        dFpointZ = CDbl(txtHeight.Text)
 
         Dim sLayerName As String
         Dim pFeaturelayer As IFeatureLayer

@@ -128,7 +128,7 @@ Public Class Gen3DflowsTests
         Assert.Equal("zones" & vbLf & "flows" & vbLf, Run("zones").Replace(vbCr, ""))
         Dim sFile = Path.Combine(sOut, "flows.shp")
         Assert.Equal(ShapeType.PolyLineZM, Shapefile.GetShapeType(sFile))
-        Assert.Equal({"3 3 303: 1 1 3, 1 1 0", "3 12 312: 1 1 3, 12 2 0", "12 3 1203: 12 2 3, 1 1 0", "12 12 1212: 12 2 3, 12 2 0"},
+        Assert.Equal({"3 3 303: 1 1 2.6, 1 1 0", "3 12 312: 1 1 2.6, 12 2 0", "12 3 1203: 12 2 2.6, 1 1 0", "12 12 1212: 12 2 2.6, 12 2 0"},
                      Shapefile.ReadAllFeatures(sFile).Select(Function(p) $"{p.Attributes("f_ZONE_ID")} {p.Attributes("t_ZONE_ID")} {p.Attributes("NetID")}: " &
                          String.Join(", ", p.Geometry.Coordinates.Select(Function(c) $"{c.X} {c.Y} {c.Z}"))))
         Assert.Equal(File.ReadAllText(Path.Combine(sData, "zones.prj")), File.ReadAllText(Path.Combine(sOut, "flows.prj")))
