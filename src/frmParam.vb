@@ -307,70 +307,76 @@ Public Class frmParam
         pDataset = pFlowFeatClass
         pWorkspaceEdit = pDataset.Workspace
         ' All inserts happen inside one edit session and operation, and StopEditing(True) saves
-        ' them.
+        ' them. An error aborts them and stops the session unsaved before it goes on.
         pWorkspaceEdit.StartEditing(False)
         pWorkspaceEdit.StartEditOperation()
-        pSeg = New Line
-        sFidIndex = pFlowFeatClass.FindField(sFidName)
-        sTidIndex = pFlowFeatClass.FindField(sTidName)
-        pPntIDIndex = pPointFeatClass.FindField(sPntIDName)
-        sNetIDIndex = pFlowFeatClass.FindField(sNetIDName)
-        ' The features are read through a cursor, as object IDs may start at 1 or have gaps.
-        pFeatureCursor = pPointFeatClass.Search(Nothing, False)
-        pFeature = pFeatureCursor.NextFeature
-        Do Until pFeature Is Nothing
-            pFeatures.Add(pFeature)
+        Try
+            pSeg = New Line
+            sFidIndex = pFlowFeatClass.FindField(sFidName)
+            sTidIndex = pFlowFeatClass.FindField(sTidName)
+            pPntIDIndex = pPointFeatClass.FindField(sPntIDName)
+            sNetIDIndex = pFlowFeatClass.FindField(sNetIDName)
+            ' The features are read through a cursor, as object IDs may start at 1 or have gaps.
+            pFeatureCursor = pPointFeatClass.Search(Nothing, False)
             pFeature = pFeatureCursor.NextFeature
-        Loop
+            Do Until pFeature Is Nothing
+                pFeatures.Add(pFeature)
+                pFeature = pFeatureCursor.NextFeature
+            Loop
 
-        ' Every ordered pair (i, j) makes one line, including a polygon paired with itself, so n
-        ' polygons give n * n lines.
-        For i = 0 To lPntFeatCount - 1 'CF start from ZERO
+            ' Every ordered pair (i, j) makes one line, including a polygon paired with itself, so n
+            ' polygons give n * n lines.
+            For i = 0 To lPntFeatCount - 1 'CF start from ZERO
 
-            pPntFeature = pFeatures(i)
-            pArea = pPntFeature.Shape
-            pPoint = pArea.Centroid
-            Dim newZA As IZAware
-            newZA = pPoint
-            ' The point is made Z-aware so that its Z value is carried into the Z-enabled
-            ' shapefile.
-            newZA.ZAware = True
-            ' The line starts at the given height above the source centroid and ends at Z = 0 on
-            ' the destination centroid.
-            pPoint.Z = dFpointZ
-
-            For j = 0 To lPntFeatCount - 1
-                pFeature = pFeatures(j)
-                pSeg = New Line
-                pSeg.FromPoint = pPoint
-                Dim pArea1 As IArea
-                pArea1 = pFeature.ShapeCopy
-                newPoint = pArea1.Centroid
-                newZA = newPoint
+                pPntFeature = pFeatures(i)
+                pArea = pPntFeature.Shape
+                pPoint = pArea.Centroid
+                Dim newZA As IZAware
+                newZA = pPoint
+                ' The point is made Z-aware so that its Z value is carried into the Z-enabled
+                ' shapefile.
                 newZA.ZAware = True
-                newPoint.Z = 0
-                pSeg.ToPoint = newPoint
-                pPolyline = New Polyline
-                ' The polyline must be Z-aware to match the HasZ geometry definition of the output
-                ' shape field.
-                newZA = pPolyline
-                newZA.ZAware = True
-                pSegColl = New Path
-                pSegColl.AddSegment(pSeg)
-                pPolyline.AddGeometry(pSegColl)
-                pNewFeature = pFlowFeatClass.CreateFeature
-                pNewFeature.Shape() = pPolyline
-                pNewFeature.Value(sFidIndex) = pPntFeature.Value(pPntIDIndex)
-                pNewFeature.Value(sTidIndex) = pFeature.Value(pPntIDIndex)
-                ' NetID puts the from-ID in front of the to-ID by shifting it intDigits decimal
-                ' places. With a maximum ID of 57 (2 digits), from 3 to 12 gives 3 * 100 + 12 =
-                ' 312. The two parts stay apart only while to-IDs are non-negative and no longer
-                ' than intDigits.
-                pNewFeature.Value(sNetIDIndex) = pPntFeature.Value(pPntIDIndex) * 10 ^ (intDigits) + pFeature.Value(pPntIDIndex)
-                pNewFeature.Store()
-            Next j
+                ' The line starts at the given height above the source centroid and ends at Z = 0 on
+                ' the destination centroid.
+                pPoint.Z = dFpointZ
 
-        Next i
+                For j = 0 To lPntFeatCount - 1
+                    pFeature = pFeatures(j)
+                    pSeg = New Line
+                    pSeg.FromPoint = pPoint
+                    Dim pArea1 As IArea
+                    pArea1 = pFeature.ShapeCopy
+                    newPoint = pArea1.Centroid
+                    newZA = newPoint
+                    newZA.ZAware = True
+                    newPoint.Z = 0
+                    pSeg.ToPoint = newPoint
+                    pPolyline = New Polyline
+                    ' The polyline must be Z-aware to match the HasZ geometry definition of the output
+                    ' shape field.
+                    newZA = pPolyline
+                    newZA.ZAware = True
+                    pSegColl = New Path
+                    pSegColl.AddSegment(pSeg)
+                    pPolyline.AddGeometry(pSegColl)
+                    pNewFeature = pFlowFeatClass.CreateFeature
+                    pNewFeature.Shape() = pPolyline
+                    pNewFeature.Value(sFidIndex) = pPntFeature.Value(pPntIDIndex)
+                    pNewFeature.Value(sTidIndex) = pFeature.Value(pPntIDIndex)
+                    ' NetID puts the from-ID in front of the to-ID by shifting it intDigits decimal
+                    ' places. With a maximum ID of 57 (2 digits), from 3 to 12 gives 3 * 100 + 12 =
+                    ' 312. The two parts stay apart only while to-IDs are non-negative and no longer
+                    ' than intDigits.
+                    pNewFeature.Value(sNetIDIndex) = pPntFeature.Value(pPntIDIndex) * 10 ^ (intDigits) + pFeature.Value(pPntIDIndex)
+                    pNewFeature.Store()
+                Next j
+
+            Next i
+        Catch
+            pWorkspaceEdit.AbortEditOperation()
+            pWorkspaceEdit.StopEditing(False)
+            Throw
+        End Try
         pWorkspaceEdit.StopEditOperation()
         pWorkspaceEdit.StopEditing(True)
     End Sub

@@ -38,6 +38,9 @@ Namespace ESRI.ArcGIS.DataSourcesFile
         Public Sub StopEditOperation() Implements IWorkspaceEdit.StopEditOperation
         End Sub
 
+        Public Sub AbortEditOperation() Implements IWorkspaceEdit.AbortEditOperation
+        End Sub
+
         Public Sub StopEditing(ByVal saveEdits As Boolean) Implements IWorkspaceEdit.StopEditing
             If saveEdits Then lstCreated.ForEach(Sub(pClass) pClass.Write())
         End Sub

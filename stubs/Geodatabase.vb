@@ -298,6 +298,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         Sub StartEditing(ByVal withUndoRedo As Boolean)
         Sub StartEditOperation()
         Sub StopEditOperation()
+        Sub AbortEditOperation()
         Sub StopEditing(ByVal saveEdits As Boolean)
     End Interface
 
