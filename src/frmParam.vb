@@ -123,13 +123,13 @@ Public Class frmParam
         pFeaturelayer = GetLayer(pMap, esriGeometryType.esriGeometryPolygon, sLayerName)
 
         Dim pGeoDataSet As IGeoDataset
-        Dim lngLngFldIndex As Long
+        Dim lFldIndex As Long
         Dim pField As IField
         Dim lFldType As Integer
         ' The layer is read as an IGeoDataset only to get its spatial reference.
         pGeoDataSet = pFeaturelayer 'polygon data set; get spatial reference from the dataset
-        lngLngFldIndex = pFeaturelayer.FeatureClass.Fields.FindField(sPntIDName)
-        pField = pFeaturelayer.FeatureClass.Fields.Field(lngLngFldIndex)
+        lFldIndex = pFeaturelayer.FeatureClass.Fields.FindField(sPntIDName)
+        pField = pFeaturelayer.FeatureClass.Fields.Field(lFldIndex)
         lFldType = pField.Type
 
         'check if the field type is integer or object ID
@@ -141,18 +141,18 @@ Public Class frmParam
         End If
 
         Dim pCursor As ICursor
-        Dim pDataStatisticis As IDataStatistics
+        Dim pDataStatistics As IDataStatistics
         Dim pResult As IStatisticsResults
         Dim pOutputLayer As IFeatureLayer
         Dim pFeatureClass As IFeatureClass
         Dim lMaxValue As Long
 
         pCursor = pFeaturelayer.Search(Nothing, False)
-        pDataStatisticis = New DataStatistics
-        pDataStatisticis.Field = sPntIDName
-        pDataStatisticis.Cursor = pCursor
+        pDataStatistics = New DataStatistics
+        pDataStatistics.Field = sPntIDName
+        pDataStatistics.Cursor = pCursor
 
-        pResult = pDataStatisticis.Statistics
+        pResult = pDataStatistics.Statistics
         lMaxValue = pResult.Maximum
         ' This is the number of decimal digits in the largest ID, used as the shift for NetID. A
         ' maximum of 57 gives 2, and 1200 gives 4.
