@@ -217,7 +217,7 @@ Public Class frmParam
         pWSF = New ShapefileWorkspaceFactory
         Dim pFeatureWorkspace As IFeatureWorkspace
 
-        pFeatureWorkspace = pWSF.OpenFromFile(sPath, CType(0, System.Int32))
+        pFeatureWorkspace = pWSF.OpenFromFile(sPath, 0)
 
         ' Create Fields
         Dim pFields As IFields
